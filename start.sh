@@ -41,3 +41,42 @@ SQLSERVER_PORT=$SQLSERVER_PORT PG_CONNECTION="Host=127.0.0.1;Port=$PG_PORT;Usern
 echo $! >"$RUN_DIR/sqlserver.pid"
 wait_port "$SQLSERVER_PORT"
 echo "SQL Server stand-in on 127.0.0.1:$SQLSERVER_PORT"
+
+[ "${1:-}" = site ] || exit 0
+
+# The example site: built into example/bin, served by fastcgi-mono-server4 behind nginx
+dotnet build example >"$RUN_DIR/build-site.log" || { cat "$RUN_DIR/build-site.log"; exit 1; }
+mkdir -p example/Images/logo
+FASTCGI_PORT=$((SITE_PORT + 1))
+MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$PWD/example" /socket=tcp:127.0.0.1:$FASTCGI_PORT \
+    >"$RUN_DIR/fastcgi.log" 2>&1 &
+echo $! >"$RUN_DIR/fastcgi.pid"
+wait_port "$FASTCGI_PORT"
+mkdir -p "$RUN_DIR/nginx"
+cat >"$RUN_DIR/nginx/nginx.conf" <<CONF
+pid $RUN_DIR/nginx.pid;
+error_log $RUN_DIR/nginx/error.log;
+events { worker_connections 64; }
+http {
+    access_log off;
+    client_body_temp_path $RUN_DIR/nginx/body;
+    fastcgi_temp_path $RUN_DIR/nginx/fastcgi;
+    proxy_temp_path $RUN_DIR/nginx/proxy;
+    uwsgi_temp_path $RUN_DIR/nginx/uwsgi;
+    scgi_temp_path $RUN_DIR/nginx/scgi;
+    client_max_body_size 10m;
+    server {
+        listen 127.0.0.1:$SITE_PORT;
+        root $PWD/example;
+        location / {
+            include /etc/nginx/fastcgi_params;
+            fastcgi_param PATH_INFO "";
+            fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
+            fastcgi_pass 127.0.0.1:$FASTCGI_PORT;
+        }
+    }
+}
+CONF
+nginx -c "$RUN_DIR/nginx/nginx.conf" -p "$RUN_DIR/nginx"
+wait_port "$SITE_PORT"
+echo "Example page: http://127.0.0.1:$SITE_PORT/upload.aspx"

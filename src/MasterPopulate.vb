@@ -985,7 +985,7 @@ Public Class MasterPopulate
         Dim dtrSICCode As SqlDataReader
         Try
 
-            strSQL = "SELECT * FROM SIC_CODE_MST WHERE STATUS = " & status
+            strSQL = "SELECT * FROM SIC_CODE_MST WHERE STATUS = '" & status & "'"
             dtrSICCode = objData.RunSQLReturnDR(strSQL)
             If dtrSICCode.HasRows Then
                 pListBox.DataSource = dtrSICCode

@@ -98,10 +98,11 @@ Public Class UploadFile
                 ' directly in ServerFolder.
                 If (imageExt = "jpeg" Or imageExt = "jpg" Or imageExt = "gif" Or imageExt = "ico" Or imageExt = "bmp") And SaveName = System.IO.Path.GetFileName(SaveName) Then
                     fileInputField.PostedFile.SaveAs(ServerFolder & SaveName)
-                    ' The new file is saved before the old one is deleted. For user id "0" the
-                    ' file is saved but no DEALER_LOGO row is written.
+                    ' The new file is saved before the old one is deleted, unless both have the same
+                    ' name and so are one file. For user id "0" the file is saved but no DEALER_LOGO
+                    ' row is written.
                     If (DealerImage IsNot Nothing) And (UserId <> "0") Then
-                        DeleteFile(ServerTargetFolder.DealerIconFolder, DealerImage)
+                        If Not String.Equals(DealerImage, SaveName, StringComparison.OrdinalIgnoreCase) Then DeleteFile(ServerTargetFolder.DealerIconFolder, DealerImage)
                         'Update 
                         Dim SqlString As String = ""
                         ' Single quotes are doubled to keep the name inside the SQL literal. CLng
@@ -151,8 +152,9 @@ Public Class UploadFile
             If (fileInputField.PostedFile IsNot Nothing) Then
                 inputFilenamePath = fileInputField.PostedFile.FileName
                 ' For "C:\pics\a.jpg" (13 chars), the reversed string has "\" at position 6, so
-                ' Mid starts at 13 - 6 + 2 = 9 and gives "a.jpg".
-                inputFileLength = InStr(1, StrReverse(inputFilenamePath), "\")
+                ' Mid starts at 13 - 6 + 2 = 9 and gives "a.jpg". The "\" put in front stands at
+                ' position Len + 1 of the reversed string, so a name without "\" stays whole.
+                inputFileLength = InStr(1, StrReverse("\" & inputFilenamePath), "\")
                 _inputFileName = Mid(inputFilenamePath, (Len(inputFilenamePath) - inputFileLength) + 2)
             Else
                 inputFilenamePath = Nothing
