@@ -295,6 +295,7 @@ Public Class SystemMaster
 
     Public Sub ActiveDeactive(ByVal sType As String, ByVal iTypeId As Integer)
         Try
+            sSql = ""
             If sType = "Partner" Then
                 sSql = "UPDATE DEALERTYPE_MST SET ISACTIVE = (SELECT CASE ISACTIVE WHEN 1 THEN 0 WHEN 0 THEN 1 END ) WHERE DEALER_TYPE_ID = " & Trim(iTypeId)
             ElseIf sType = "Source" Then

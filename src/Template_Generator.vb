@@ -201,6 +201,7 @@ Public Class Template_Generator
                             strError += "<br> - Invalid " + strField + "..."
                             ValidateColumn = strError
                         End If
+                        sdr.Close()
                     End If
                 Case "manufacturer"
                     Dim iDealerId As Integer = 0
@@ -350,6 +351,7 @@ Public Class Template_Generator
                         sRetVal = "- Invalid State"
                         bIsValid = False
                     End If
+                    sdr.Close()
                 Case "stateid"
                     sQuery = "SELECT state_id_pk FROM STATES WHERE state_short = '" & SQLEscape(sColumnData.Trim) & "' OR state = '" & SQLEscape(sColumnData.Trim) & "'"
                     sdr = objDataAccess.RunSQLReturnDR(sQuery)
@@ -407,11 +409,11 @@ Public Class Template_Generator
                             sRetVal = sdr("P_Id_Pk")
                             bIsValid = True
                         End If
-                        sdr.Close()
                     Else
                         sRetVal = "- Invalid Priority"
                         bIsValid = False
                     End If
+                    sdr.Close()
                 Case "salesperson"
                     sQuery = "SELECT * FROM  EMPLOYEE_DTL WHERE STORE_ID_FK = " & Val(sStoreId) & " AND USER_ID_FK = " & Val(sLoginId) & " AND RTRIM(LTRIM(EMP_NAME)) = '" & SQLEscape(sColumnData) & "'"
                     sdr = objDataAccess.RunSQLReturnDR(sQuery)
@@ -422,6 +424,7 @@ Public Class Template_Generator
                         sRetVal = "- Invalid Sales Person"
                         bIsValid = False
                     End If
+                    sdr.Close()
                 Case "item"
                     sQuery = "select Item_Short from item_mst where item_short='" & SQLEscape(sColumnData) & "' and ','+Dealer_Ids+',' LIKE '%," & SQLEscape(sLoginId) & ",%'"
                     sdr = objDataAccess.RunSQLReturnDR(sQuery)
@@ -432,6 +435,7 @@ Public Class Template_Generator
                         sRetVal = "- Invalid Item"
                         bIsValid = False
                     End If
+                    sdr.Close()
                 Case "campaign"
                     Dim CampParameter As String() = sColumnData.Split("-")
                     If CampParameter(0) = "DMC" Or CampParameter(0) = "EMC" Or CampParameter(0) = "EVE" Then

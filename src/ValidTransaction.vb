@@ -343,7 +343,8 @@ Public Class ValidTransaction
 
     Public Function isValidSalesPerson(ByVal salesperson As Integer, ByVal pCategoryId As String) As Integer
         Try
-            ' Counts active employees with this id when the category is "5".
+            ' Counts active employees with this id when the category is "5", and none otherwise.
+            SQl = ""
             If pCategoryId = "5" Then
                 SQl = "SELECT COUNT(0) FROM EMPLOYEE_DTL WHERE EMPLOYEE_DTL.isactive = 1 AND Emp_id_pk = " & salesperson
             End If
@@ -365,6 +366,7 @@ Public Class ValidTransaction
     Public Function isValidStoreId(ByVal store As String, ByVal pCategoryId As String, ByVal pRole As String, ByVal pDealerId As String, ByVal pLoginId As String, ByVal pStoreId As String) As Integer
         'If (user given storeid = StoreId or Dealer_StoreId) Then I am using the Or clause.
         Try
+            SQl = ""
             If pCategoryId = "5" Then
 
                 SQl = " SELECT COUNT(0) FROM STORE_DTL,USER_DETAIL  WHERE User_id_pk = User_id_fk AND (Dealer_id + '' + REPLICATE(0, 6 - LEN(Dealer_Storeid)) + Dealer_Storeid =  '" & Replace(objValidation.myTrim(store), "'", "''") & "' OR Dealer_Storeid = '" & Replace(objValidation.myTrim(store), "'", "''") & "')  AND User_id_pk = '" & Replace(pLoginId, "'", "''") & "'"

@@ -67,8 +67,9 @@ Public Class MasterPopulateTests
     Public Sub FillsInTwoStepsAndFromDataSets()
         Seed("STATES,USER_DETAIL,DEALERTYPE_MST,TBL_SERVICE_TYPE,TBL_VENDOR_MST",
              "INSERT INTO STATES VALUES (1, 'Texas', 'TX', 2), (2, 'Alaska', 'AK', 1), (3, 'Ohio', 'OH', 2)",
-             "INSERT INTO USER_DETAIL (USER_ID_PK, USER_NAME, USER_CAT_ID_FK, DEALER_ID, DEALER_TYPE_FK, STATUS_ID_FK, WORKINGSTATE) VALUES " &
-             "(9, 'Ann', 3, NULL, NULL, NULL, '1,3'), (21, 'Bolt Co', 5, 'D21', 1, 2, NULL), (22, 'Cog Co', 5, 'D22', 1, 2, NULL), (23, 'Dim Co', 5, 'D23', 1, 1, NULL)",
+             "INSERT INTO USER_DETAIL (USER_ID_PK, USER_NAME, USER_CAT_ID_FK, DEALER_ID, DEALER_TYPE_FK, STATUS_ID_FK, WORKINGSTATE, APPROVED_BY_NATIONAL_FK) VALUES " &
+             "(9, 'Ann', 3, NULL, NULL, NULL, '1,3', 7), (10, 'Cy', 3, NULL, NULL, NULL, NULL, 8), (21, 'Bolt Co', 5, 'D21', 1, 2, NULL, NULL), " &
+             "(22, 'Cog Co', 5, 'D22', 1, 2, NULL, NULL), (23, 'Dim Co', 5, 'D23', 1, 1, NULL, NULL)",
              "INSERT INTO DEALERTYPE_MST VALUES (1, 'Gold', 1)",
              "INSERT INTO TBL_SERVICE_TYPE (TYPE_ID_PK, DEALER_IDS) VALUES (6, '21,23'), (6, '22')",
              "INSERT INTO TBL_VENDOR_MST VALUES (1, 'Zed', 'Ray', 1), (2, 'Al', NULL, 1), (3, 'Old', 'One', 0)")
@@ -76,6 +77,10 @@ Public Class MasterPopulateTests
         Dim ddlState As New DropDownList
         objPopulate.Working_States(ddlState, "9")
         Assert.Equal({"TX - Texas", "OH - Ohio"}, Texts(ddlState.Items))
+
+        Dim ddlUser As New DropDownList
+        objPopulate.Populate_User(ddlUser, 2, "Approved_by_national_fk = 7")
+        Assert.Equal({"-- Select User --", "Ann"}, Texts(ddlUser.Items))
 
         Dim lstDealer As New ListBox
         objPopulate.Populate_PromoDealerName(lstDealer, "1", "6")

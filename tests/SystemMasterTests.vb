@@ -49,6 +49,9 @@ Public Class SystemMasterTests
             objMaster.ActiveDeactive(arrType(0), 7)
             Assert.Equal({1, 1}, Rows(sFlag).Cast(Of DataRow)().Select(Function(objRow) CInt(objRow(0))))
         Next
+        ' a type it does not name changes no row, even after one that it names
+        objMaster.ActiveDeactive("Region", 7)
+        Assert.Equal({1, 1}, Rows("SELECT ISACTIVE FROM CAMPAIGN_SCRIPT_MST ORDER BY SCRIPTID").Cast(Of DataRow)().Select(Function(objRow) CInt(objRow(0))))
     End Sub
 
 End Class

@@ -46,9 +46,9 @@ Public Class TemplateGeneratorTests
         Assert.Equal(1, objTemplate.StateId)
         Assert.Equal("", Column("varchar", "d21", "dealerid"))
         Assert.Equal(21, objTemplate.DealerId)
-        Assert.Equal("", Column("varchar", "D21000045", "storeid"))
+        Assert.Equal("", Column("varchar", "d21000045", "storeid"))
         Assert.Equal(7, objTemplate.StoreId)
-        Assert.Equal("", Column("varchar", "1-High", "priority"))
+        Assert.Equal("", Column("varchar", "1-high", "priority"))
         Assert.Equal(3, objTemplate.PriorityId)
         Assert.Equal("", Column("varchar", "acme", "manufacturer"))
         Assert.Equal(30, objTemplate.ManufacturerId)
@@ -85,13 +85,27 @@ Public Class TemplateGeneratorTests
         Assert.Equal("1|True", Runtime("stateid", " Texas "))
         Assert.Equal("- Invalid State|False", Runtime("stateid", "ZZ", True))
         Assert.Equal("3|True", Runtime("priority", "high"))
+        Assert.Equal("3|True", Runtime("priority", "1-high"))
         Assert.Equal("- Invalid Priority|False", Runtime("priority", "Low", True))
-        Assert.Equal("Ann|True", Runtime("salesperson", "Ann"))
+        Assert.Equal("ann|True", Runtime("salesperson", "ann"))
         Assert.Equal("- Invalid Sales Person|False", Runtime("salesperson", "Bob", True))
         Assert.Equal("p1|True", Runtime("item", "p1"))
         Assert.Equal("- Invalid Item|False", Runtime("item", "S1", True))
         Assert.Equal("DMC-spring|True", Runtime("campaign", "DMC-spring"))
         Assert.Equal("No Campaign Sent|True", Runtime("campaign", "EVE-spring"))
+    End Sub
+
+    ' A page checks an uploaded file cell by cell on one object: each check gives its connection back.
+    <Fact>
+    Public Sub RowChecks_RunMoreTimesThanThePoolHolds()
+        SeedPartner()
+        For iRow As Integer = 1 To 101
+            Assert.Equal("tx|True", Runtime("state", "tx"))
+            Assert.Equal("- Invalid Priority|False", Runtime("priority", "Low", True))
+            Assert.Equal("Ann|True", Runtime("salesperson", "Ann"))
+            Assert.Equal("p1|True", Runtime("item", "p1"))
+            Assert.Equal("", Column("varchar", "DMC-Spring", "campaign"))
+        Next
     End Sub
 
     ' Partner D21 (user 21) with store 45, priority 1-High, an employee Ann, item P1 of maker Acme and a DMC campaign.

@@ -16,6 +16,9 @@ Public Class ValidTransactionTests
         Assert.Equal("<br> - Invalid Email", objValid.ISvalidEmail("ann.lee.example.com"))
         Assert.Equal("", objValid.isvalidwebsite("WWW.example.com"))
         Assert.Equal("<br> - Invalid Website", objValid.isvalidwebsite("example.com"))
+        ' both are optional
+        Assert.Equal("", objValid.ISvalidEmail(""))
+        Assert.Equal("", objValid.isvalidwebsite(""))
     End Sub
 
     <Fact>
@@ -28,6 +31,8 @@ Public Class ValidTransactionTests
              "INSERT INTO TRAN_ITEM VALUES (1, 'SN1', 'p1', 2), (2, '', 'P1', 0), (2, 'SN2', 'ZZ', 1)")
         Assert.Equal("", objValid.IsValidTransaction(1, True, "D21", "5"))
         Assert.Equal("", objValid.IsValidTransaction(1, False, "D21", "5"))
+        ' a category without a sales person check counts none, on a used object as on a new one
+        Assert.Equal("sPerson,", objValid.IsValidTransaction(1, True, "D21", "3"))
         Assert.Equal("FName,bphone,email,website,role,date,sPerson,invoicenumber,qty,0,Serial,0,Item,1,", objValid.IsValidTransaction(2, True, "D21", "5"))
         Assert.Equal("FName,", objValid.IsValidTransaction(2, False, "D21", "5"))
     End Sub
@@ -43,7 +48,7 @@ Public Class ValidTransactionTests
         Assert.Equal(1, objValid.isValidSalesPerson(9, "5"))
         Assert.Equal(0, objValid.isValidSalesPerson(8, "5"))
         ' a partner's own store, by its full or its bare id
-        Assert.Equal(1, objValid.isValidStoreId(" D21000045 ", "5", "", "", "21", "0"))
+        Assert.Equal(1, objValid.isValidStoreId(" d21000045 ", "5", "", "", "21", "0"))
         Assert.Equal(1, objValid.isValidStoreId("45", "5", "", "", "21", "0"))
         Assert.Equal(0, objValid.isValidStoreId("D21000046", "5", "", "", "21", "0"))
         ' an employee role: the dealer's stores, or the stores of employee pLoginId
@@ -52,6 +57,8 @@ Public Class ValidTransactionTests
         Assert.Equal(0, objValid.isValidStoreId("D22000045", "3", "10", "D21", "9", "7"))
         Assert.Equal(1, objValid.isValidState("1"))
         Assert.Equal(0, objValid.isValidState("TX"))
+        ' a store check counts none for a category and role it does not name, whatever ran before
+        Assert.Equal(0, objValid.isValidStoreId("D21000045", "3", "2", "21", "9", "0"))
     End Sub
 
 End Class
