@@ -127,8 +127,8 @@ Public Class MasterPopulate
                     .DataTextField = "Item_Desc"
                     .DataBind()
                 End With
-                dtrStore.Close()
             End If
+            dtrStore.Close()
         Catch ex As Exception
         Finally
             dtrStore = Nothing
@@ -169,8 +169,8 @@ Public Class MasterPopulate
                 genericdropdown.DataValueField = "Month_Id"
                 genericdropdown.DataTextField = "Month_Val"
                 genericdropdown.DataBind()
-                drTran.Close()
             End If
+            drTran.Close()
         Catch ex As Exception
         Finally
             drTran = Nothing
@@ -214,6 +214,7 @@ Public Class MasterPopulate
                 pDropDown.DataValueField = "Role_id"
                 pDropDown.DataBind()
             End If
+            dtrRole.Close()
 
             pDropDown.Items.Insert(0, New System.Web.UI.WebControls.ListItem("--Select Role--", "-1"))
 
@@ -619,13 +620,15 @@ Public Class MasterPopulate
 
             If Directory.Exists(sPath) Then
                 resultString = Path.GetFileName(genericInputFile.PostedFile.FileName)
+                ' only an image is saved, as with the other logo savers
+                If Array.IndexOf({".jpeg", ".jpg", ".gif", ".ico", ".bmp"}, Path.GetExtension(resultString).ToLower) < 0 Then resultString = ""
                 If objValidation.myTrim(resultString) <> "" Then
                     genericInputFile.PostedFile.SaveAs(sPath & resultString)
                 End If
             End If
 
         Catch ex As Exception
-
+            resultString = ""
         End Try
 
         Return objValidation.myTrim(resultString)
@@ -992,8 +995,8 @@ Public Class MasterPopulate
                 pListBox.DataTextField = "SIC_Code"
                 pListBox.DataValueField = "SIC_Code_id"
                 pListBox.DataBind()
-                dtrSICCode.Close()
             End If
+            dtrSICCode.Close()
         Catch ex As Exception
 
         End Try
@@ -1045,6 +1048,7 @@ Public Class MasterPopulate
                     iFrom = iFrom + iInterval
                 End While
             End If
+            dtr.Close()
             pDropDown.Items.Insert(0, New ListItem(pDefault, 0))
         Catch ex As Exception
         End Try
@@ -1063,6 +1067,7 @@ Public Class MasterPopulate
                     .DataBind()
                 End With
             End If
+            dtr.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -1078,6 +1083,7 @@ Public Class MasterPopulate
                 drpLocationID.DataTextField = "Dealer_StoreId"
                 drpLocationID.DataBind()
             End If
+            dtr.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -1096,6 +1102,7 @@ Public Class MasterPopulate
                 drpLocationID.DataTextField = "Dealer_StoreId"
                 drpLocationID.DataBind()
             End If
+            dtr.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -1115,6 +1122,7 @@ Public Class MasterPopulate
                 drpLocationID.DataTextField = "Dealer_StoreId"
                 drpLocationID.DataBind()
             End If
+            dtr.Close()
             drpLocationID.Items.Insert(0, New ListItem("--Select LocationID--", -1))
         Catch ex As Exception
         End Try
@@ -1134,6 +1142,7 @@ Public Class MasterPopulate
                 drpLocationID.DataTextField = "Dealer_StoreId"
                 drpLocationID.DataBind()
             End If
+            dtr.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -1150,6 +1159,7 @@ Public Class MasterPopulate
                 drpTitle.DataValueField = "Contact_Title_id"
                 drpTitle.DataBind()
             End If
+            dtr.Close()
             drpTitle.Items.Insert(0, New System.Web.UI.WebControls.ListItem("--Select Title--", "-1"))
         Catch ex As Exception
         End Try
@@ -1169,6 +1179,7 @@ Public Class MasterPopulate
                 drpLocation.DataBind()
                 drpLocation.Items.Insert(0, New ListItem("--Select Location--", -1))
             End If
+            dtSource.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -1186,6 +1197,7 @@ Public Class MasterPopulate
                 drpLocation.DataBind()
                 drpLocation.Items.Insert(0, New ListItem("--Select Location--", -1))
             End If
+            dtSource.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -1205,6 +1217,7 @@ Public Class MasterPopulate
                 drpGeneric.DataBind()
                 drpGeneric.Items.Insert(0, New System.Web.UI.WebControls.ListItem("--Select PartnerId--", "-1"))
             End If
+            dtr.Close()
         Catch ex As Exception
 
         End Try
@@ -1224,6 +1237,7 @@ Public Class MasterPopulate
                 drpGeneric.DataBind()
                 drpGeneric.Items.Insert(0, New System.Web.UI.WebControls.ListItem("--Select PartnerId--", "-1"))
             End If
+            dtrDealer.Close()
         Catch ex As Exception
 
         End Try
@@ -1245,8 +1259,8 @@ Public Class MasterPopulate
                     .DataTextField = "CATEGORY"
                     .DataBind()
                 End With
-                dtrCategory.Close()
             End If
+            dtrCategory.Close()
         Catch ex As Exception
         Finally
             dtrCategory = Nothing
@@ -1437,8 +1451,8 @@ Public Class MasterPopulate
             While dtrCategory.Read
                 sCategories = sCategories & dtrCategory("Dealer_Category_ids") & ","
             End While
-            sCategories = sCategories.Substring(0, sCategories.Length - 1)
             dtrCategory.Close()
+            sCategories = sCategories.Substring(0, sCategories.Length - 1)
             sSQL = "SELECT Dealer_Type_id,Dealer_Type FROM DEALERTYPE_MST Where Dealer_type_id in (" & SqlNumberList(sCategories) & ") ORDER BY Dealer_Type "
             dtrCategory = objData.RunSQLReturnDR(sSQL)
             If dtrCategory.HasRows Then
@@ -1467,8 +1481,8 @@ Public Class MasterPopulate
             While dtrCategory.Read
                 sCategories = sCategories & dtrCategory("Dealer_Category_ids") & ","
             End While
-            sCategories = sCategories.Substring(0, sCategories.Length - 1)
             dtrCategory.Close()
+            sCategories = sCategories.Substring(0, sCategories.Length - 1)
 
             sSQL = "SELECT Dealer_Type_id,Dealer_Type FROM DEALERTYPE_MST Where Dealer_type_id in (" & SqlNumberList(sCategories) & ") ORDER BY Dealer_Type "
             dtrCategory = objData.RunSQLReturnDR(sSQL)
@@ -1499,8 +1513,8 @@ Public Class MasterPopulate
                 While dtrDealer.Read
                     sDealers = sDealers & dtrDealer("Dealer_ids") & ","
                 End While
-                sDealers = sDealers.Substring(0, sDealers.Length - 1)
                 dtrDealer.Close()
+                sDealers = sDealers.Substring(0, sDealers.Length - 1)
 
                 sSQL = "Select User_id_pk, Dealer_Type+'--'+Dealer_id +'--'+ User_Name AS Dealer from user_detail UD ,DEALERTYPE_MST DT where user_cat_id_fk=5 and status_id_fk=2 AND DT.Dealer_Type_id =UD.Dealer_type_fk  AND DT.Dealer_Type_id in(" & SqlNumberList(sCategoryID) & ") AND User_id_pk IN (" & SqlNumberList(sDealers) & ")ORDER BY Dealer_Type"
                 dtrDealer = objData.RunSQLReturnDR(sSQL)
@@ -1531,8 +1545,8 @@ Public Class MasterPopulate
                 While dtrDealer.Read
                     sDealers = sDealers & dtrDealer("Dealer_ids") & ","
                 End While
-                sDealers = sDealers.Substring(0, sDealers.Length - 1)
                 dtrDealer.Close()
+                sDealers = sDealers.Substring(0, sDealers.Length - 1)
 
                 sSQL = "Select User_id_pk, Dealer_Type+'--'+Dealer_id +'--'+ User_Name AS Dealer from user_detail UD ,DEALERTYPE_MST DT where user_cat_id_fk=5 and status_id_fk=2 AND DT.Dealer_Type_id =UD.Dealer_type_fk  AND DT.Dealer_Type_id in(" & SqlNumberList(sCategoryID) & ") AND User_id_pk IN (" & SqlNumberList(sDealers) & ")ORDER BY Dealer_Type"
                 dtrDealer = objData.RunSQLReturnDR(sSQL)
@@ -1568,8 +1582,8 @@ Public Class MasterPopulate
                     .DataTextField = "SER_NAME"
                     .DataBind()
                 End With
-                dtrType.Close()
             End If
+            dtrType.Close()
             pDropDown.Items.Insert(0, New System.Web.UI.WebControls.ListItem("--Select Service--", 0))
         Catch ex As Exception
         Finally
@@ -1602,8 +1616,8 @@ Public Class MasterPopulate
                     .DataTextField = "TYPE_NAME"
                     .DataBind()
                 End With
-                dtrType.Close()
             End If
+            dtrType.Close()
             pDropDown.Items.Insert(0, New ListItem("--Select Campaign Type--", 0))
         Catch ex As Exception
         Finally
@@ -1626,8 +1640,8 @@ Public Class MasterPopulate
                     .DataTextField = "PROMO_NAME"
                     .DataBind()
                 End With
-                dtrType.Close()
             End If
+            dtrType.Close()
             pDropDown.Items.Insert(0, New System.Web.UI.WebControls.ListItem("--Select Promotion Offer--", 0))
         Catch ex As Exception
         Finally
@@ -1652,8 +1666,8 @@ Public Class MasterPopulate
                     .DataTextField = "STATUS_DESC"
                     .DataBind()
                 End With
-                dtrStatus.Close()
             End If
+            dtrStatus.Close()
             pDropDown.Items.Insert(0, New System.Web.UI.WebControls.ListItem("--Select--", 0))
         Catch ex As Exception
         Finally
@@ -1675,8 +1689,8 @@ Public Class MasterPopulate
                     .DataTextField = "SHIP_TYPE"
                     .DataBind()
                 End With
-                dtrMethod.Close()
             End If
+            dtrMethod.Close()
             pDropDown.Items.Insert(0, New ListItem("--Select--", 0))
         Catch ex As Exception
         Finally
@@ -1697,8 +1711,8 @@ Public Class MasterPopulate
                     .DataTextField = "USERCAT_DESC"
                     .DataBind()
                 End With
-                dtrCategory.Close()
             End If
+            dtrCategory.Close()
             pDropDown.Items.Insert(0, New ListItem("--Select User Category--", 0))
         Catch ex As Exception
         Finally
@@ -1720,8 +1734,8 @@ Public Class MasterPopulate
                     .DataTextField = "SUBJECT"
                     .DataBind()
                 End With
-                dtrTemplate.Close()
             End If
+            dtrTemplate.Close()
             pDropDown.Items.Insert(0, New ListItem("--Select--", 0))
         Catch ex As Exception
         Finally
@@ -1744,8 +1758,8 @@ Public Class MasterPopulate
                     .DataValueField = "User_Id_Pk"
                     .DataBind()
                 End With
-                dtrDealer.Close()
             End If
+            dtrDealer.Close()
 
             pDropDown.Items.Insert(0, New ListItem("--Select Partner--", -1))
         Catch objExp As Exception
@@ -1770,8 +1784,8 @@ Public Class MasterPopulate
                     .DataValueField = "P_ID_PK"
                     .DataBind()
                 End With
-                dtrPriority.Close()
             End If
+            dtrPriority.Close()
 
             pDropDown.Items.Insert(0, New ListItem("--Select Priority--", -1))
         Catch objExp As Exception
@@ -1795,6 +1809,7 @@ Public Class MasterPopulate
             End If
             dropdown.Items.Add(oListItem)
         End While
+        drColumn.Close()
 
         dropdown.Items.Insert(0, New ListItem("--Select Header--", -1))
     End Sub

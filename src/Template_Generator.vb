@@ -188,7 +188,7 @@ Public Class Template_Generator
                 Case "campaign"
                     Dim CampParameter As String() = strValue.Split("-")
                     If CampParameter(0).ToLower.Trim = "dmc" Or CampParameter(0).ToLower.Trim = "emc" Or CampParameter(0).ToLower.Trim = "eve" Then
-                        Dim sCampName As String = CampParameter(1).Trim.ToLower
+                        Dim sCampName As String = If(CampParameter.Length > 1, CampParameter(1), "").Trim.ToLower
                         If CampParameter(0).ToLower.Trim = "dmc" Then
                             sQuery = "select Camp_Order_Name From tbl_DMC_Generation Where Camp_Order_Name = '" + SQLEscape(sCampName) + "' AND Dealer_Id_Fk = (SELECT USER_ID_Pk FROM USER_DETAIL WHERE DEALER_ID='" & SQLEscape(sDealerId) & "')"
                         ElseIf CampParameter(0).ToLower.Trim = "emc" Then
@@ -393,7 +393,7 @@ Public Class Template_Generator
                         bIsValid = False
                     End If
                 Case "valid"
-                    regexObj = New System.Text.RegularExpressions.Regex("^0|1$")
+                    regexObj = New System.Text.RegularExpressions.Regex("^(0|1)$")
                     If regexObj.IsMatch(sColumnData) Then
                         sRetVal = sColumnData
                         bIsValid = True
@@ -439,7 +439,7 @@ Public Class Template_Generator
                 Case "campaign"
                     Dim CampParameter As String() = sColumnData.Split("-")
                     If CampParameter(0) = "DMC" Or CampParameter(0) = "EMC" Or CampParameter(0) = "EVE" Then
-                        Dim sCampName As String = CampParameter(1).Trim
+                        Dim sCampName As String = If(CampParameter.Length > 1, CampParameter(1), "").Trim
                         If CampParameter(0) = "DMC" Then
                             sQuery = "select CAMP_ORDER_NAME From tbl_DMC_Generation Where Camp_Order_Name = '" & SQLEscape(sCampName) & "' AND Dealer_Id_Fk = " & Val(sLoginId)
                         ElseIf CampParameter(0) = "EMC" Then

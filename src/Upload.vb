@@ -30,7 +30,7 @@ Public Class Upload
 
             str_Img = UserId + "_" + str_Img
 
-            Dim str_temp() = str_Img.Split(".")
+            Dim str_temp() = {System.IO.Path.GetFileNameWithoutExtension(str_Img), System.IO.Path.GetExtension(str_Img).TrimStart("."c)}
             If Not FileField.PostedFile.FileName = "" And Not FileField.PostedFile Is Nothing Then
                 If str_temp(1) = "jpeg" Or str_temp(1) = "jpg" Or str_temp(1) = "gif" Or str_temp(1) = "ico" Or str_temp(1) = "bmp" Then
                     FileField.PostedFile.SaveAs(Mapath & "/" & str_temp(0) & "." & str_temp(1))
@@ -50,6 +50,7 @@ Public Class Upload
                               "values(" & Val(UserId) & ",'" & str_Img.Replace("'", "''") & "')"
                         objData.RunSQL(str)
                     End If
+                    sdr.Close()
                     Return str_Img
                 Else
                     Return Nothing

@@ -179,6 +179,7 @@ Public Class UploadFile
         Else
             ReturnDealerImage = Nothing
         End If
+        iDataReader.Close()
 
     End Function
 

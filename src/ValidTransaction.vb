@@ -12,8 +12,7 @@ Public Class ValidTransaction
 
     ''' <summary>
     ''' Returns a comma-terminated code list such as "FName,email," or "" when all fields pass. When
-    ''' validateall is False it stops at the first failure. An exception leaves Errs as already set,
-    ''' which is Nothing if it was not set yet.
+    ''' validateall is False it stops at the first failure. An exception is passed on to the caller.
     ''' </summary>
     Function IsValidTransaction(ByVal tranId As Integer, ByVal validateall As Boolean, ByVal pDealerId As String, ByVal pCategoryId As String) As String
 
@@ -24,7 +23,7 @@ Public Class ValidTransaction
         Dim i, j As Integer
         Dim record As Integer = 0
         Dim strErr As New StringBuilder
-        ' Bounds of 100 give room for 101 item rows at indexes 0 to 100.
+        ' The item arrays are sized to the item rows when these are read.
         Dim arritemcat_id_fk(100) As String
         Dim arritemshort_name(100) As String
         Dim arrqty(100) As Integer
@@ -75,6 +74,7 @@ Public Class ValidTransaction
                 End With
             End If
             If DS.Tables(2).Rows.Count > 0 Then
+                ReDim arritemcat_id_fk(DS.Tables(2).Rows.Count - 1), arritemshort_name(DS.Tables(2).Rows.Count - 1), arrqty(DS.Tables(2).Rows.Count - 1)
                 ' The For loop leaves record at the row count, and the item loops below use it as
                 ' their bound.
                 For record = 0 To DS.Tables(2).Rows.Count - 1
@@ -257,7 +257,7 @@ Public Class ValidTransaction
 
             Errs = strErr.ToString()
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return Errs
@@ -273,15 +273,15 @@ Public Class ValidTransaction
     End Function
 
     ''' <summary>
-    ''' Returns "date" when the text is not a date or its first "/" part is above 12, so
-    ''' "13/01/2020" is rejected. Otherwise it returns Nothing, which callers' &lt;&gt; "" test
-    ''' treats as valid.
+    ''' Returns "date" when the text is not a date or, written with "/", its first part is above 12,
+    ''' so "13/01/2020" is rejected and "2020-01-15" passes. Otherwise it returns Nothing, which
+    ''' callers' &lt;&gt; "" test treats as valid.
     ''' </summary>
     Public Function isvaliddate(ByVal InvoiceDate As String) As String
         Const strLookingFor As String = "/"
         If IsDate(InvoiceDate) = False Then
             Return "date"
-        ElseIf CDbl(InvoiceDate.Split(strLookingFor)(0)) > 12 Then
+        ElseIf InvoiceDate.Contains(strLookingFor) AndAlso CDbl(InvoiceDate.Split(strLookingFor)(0)) > 12 Then
             Return "date"
         End If
     End Function

@@ -92,6 +92,41 @@ Public Class MasterPopulateTests
         Assert.Equal({"0", "2", "1"}, Values(ddlVendor.Items))
     End Sub
 
+    ' A page fills its lists on every load: each fill gives its connection back.
+    <Fact>
+    Public Sub ListFills_RunMoreTimesThanThePoolHolds()
+        Seed("PC_COUNT_MST,CONSUMER_DETAIL,CONSUMER_LOCATION,USER_DETAIL,STORE_DTL,EMPLOYEE_DTL,CONTACT_TITLE,ROLE_MST,RUNTIME_COLUMN_MST",
+             "INSERT INTO PC_COUNT_MST VALUES ('Sites', 1, 2, 1)",
+             "INSERT INTO CONSUMER_DETAIL VALUES (3, 'Zinc Co', 1, 1)",
+             "INSERT INTO CONSUMER_LOCATION VALUES (12, 'Depot', 3)",
+             "INSERT INTO USER_DETAIL (USER_ID_PK, USER_NAME, USER_CAT_ID_FK, DEALER_ID) VALUES (42, 'Bolt Co', 5, 'D1')",
+             "INSERT INTO STORE_DTL VALUES (7, 42, '45', 'Main', 1)",
+             "INSERT INTO EMPLOYEE_DTL VALUES (9, 7, 42, 'Ann', 1)",
+             "INSERT INTO CONTACT_TITLE VALUES (1, 'Mr', 1)",
+             "INSERT INTO ROLE_MST VALUES (2, 'Clerk', 1)",
+             "INSERT INTO RUNTIME_COLUMN_MST VALUES (4, '1-varchar-0', 'Name')")
+        For iLoad As Integer = 1 To 11
+            Dim arrLists() As DropDownList = Enumerable.Range(0, 13).Select(Function(i) New DropDownList).ToArray()
+            objPopulate.Populate_PCSERVER(arrLists(0), "", "Server")
+            objPopulate.Populate_Company_List(arrLists(1))
+            objPopulate.Populate_LocationID(arrLists(2), "D1", "42")
+            objPopulate.Populate_LocationID(arrLists(3), "42")
+            objPopulate.Populate_LocationIdTran(arrLists(4), "42")
+            objPopulate.Populate_DealerStoreID(arrLists(5), "D1", "9")
+            objPopulate.Populate_ContactTitle(arrLists(6))
+            objPopulate.populate_Roles(arrLists(7))
+            objPopulate.PopulateRunTimeColumns(arrLists(8), 4)
+            objPopulate.Populate_ConsumerLocation(arrLists(9), "3")
+            objPopulate.Populate_ConsumerLocationWithID(arrLists(10), "3")
+            objPopulate.Populate_DealerID(arrLists(11))
+            objPopulate.Populate_Dealer_Id(arrLists(12))
+            Assert.Equal({"Select no of Site.|1|2", "Zinc Co", "D1000045-Main", "D1000045-Main", "--Select LocationID--|D1000045-Main",
+                          "D1000045-Main", "--Select Title--|Mr", "--Select Role--|Clerk", "--Select Header--|Name", "--Select Location--|Depot",
+                          "--Select Location--|12 Depot", "--Select PartnerId--|D1", "--Select PartnerId--|D1"},
+                         arrLists.Select(Function(ddlList) String.Join("|", Texts(ddlList.Items))))
+        Next
+    End Sub
+
     <Fact>
     Public Sub SicCode_ByStatus()
         Seed("SIC_CODE_MST", "INSERT INTO SIC_CODE_MST VALUES (1, '0111', 1, '1'), (2, '0112', 1, '0'), (3, '0113', 2, '1')")

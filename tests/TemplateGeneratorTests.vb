@@ -57,7 +57,7 @@ Public Class TemplateGeneratorTests
         Assert.Equal("", Column("varchar", "DMC-Spring", "campaign"))
 
         For Each arrUnknown As String() In {({"ZZ", "state"}), ({"D99", "dealerid"}), ({"D21000046", "storeid"}), ({"2-High", "priority"}),
-                                            ({"Other", "manufacturer"}), ({"S1", "item"}), ({"FR", "country"}), ({"EMC-Spring", "campaign"})}
+                                            ({"Other", "manufacturer"}), ({"S1", "item"}), ({"FR", "country"}), ({"EMC-Spring", "campaign"}), ({"DMC", "campaign"})}
             Assert.Equal("<br> - Invalid Field...", Column("varchar", arrUnknown(0), arrUnknown(1)))
         Next
     End Sub
@@ -93,6 +93,7 @@ Public Class TemplateGeneratorTests
         Assert.Equal("- Invalid Item|False", Runtime("item", "S1", True))
         Assert.Equal("DMC-spring|True", Runtime("campaign", "DMC-spring"))
         Assert.Equal("No Campaign Sent|True", Runtime("campaign", "EVE-spring"))
+        Assert.Equal("No Campaign Sent|True", Runtime("campaign", "DMC"))
     End Sub
 
     ' A page checks an uploaded file cell by cell on one object: each check gives its connection back.

@@ -53,6 +53,11 @@ Public Class UploadTests
         Assert.Equal("42_new.jpg", Post(sButton, "42", "new.jpg"))
         Assert.Equal("42_new.jpg", LogoRow("42"))
         Assert.Equal("GIF89a new.jpg", File.ReadAllText(sLogoFolder & "42_new.jpg"))
+
+        ' a name of more than one dot
+        Assert.Equal("42_my.logo.gif", Post(sButton, "42", "my.logo.gif"))
+        Assert.Equal("42_my.logo.gif", LogoRow("42"))
+        Assert.True(File.Exists(sLogoFolder & "42_my.logo.gif"))
     End Sub
 
     <Fact>
@@ -66,6 +71,9 @@ Public Class UploadTests
     Public Sub UploadImage_SavesUnderLogoPath()
         Assert.Equal("banner.bmp", Post("SaveMasterPopulate", "42", "banner.bmp"))
         Assert.Equal("GIF89a banner.bmp", File.ReadAllText(sLogoFolder & "banner.bmp"))
+        ' a file that is not an image is not saved
+        Assert.Equal("", Post("SaveMasterPopulate", "42", "notes.aspx"))
+        Assert.False(File.Exists(sLogoFolder & "notes.aspx"))
     End Sub
 
 End Class

@@ -7,6 +7,7 @@ Public Class ValidTransactionTests
         Assert.Equal("", objValid.isvaliddate("12/31/2020") & "")
         Assert.Equal("date", objValid.isvaliddate("13/01/2020"))
         Assert.Equal("date", objValid.isvaliddate("someday"))
+        Assert.Equal("", objValid.isvaliddate("2020-01-15") & "")
         Assert.Equal("", objValid.isValidPostalCode("02134"))
         Assert.Equal("postal", objValid.isValidPostalCode("1234a"))
         Assert.Equal("postal", objValid.isValidPostalCode("1234"))
@@ -26,8 +27,8 @@ Public Class ValidTransactionTests
         TemplateGeneratorTests.SeedPartner()
         Seed("TRAN_CONTACT,TRAN_COMPANY,TRAN_ITEM",
              "INSERT INTO TRAN_CONTACT (TRAN_ID_FK, FIRST_NAME, LAST_NAME, EMAIL, BUSINESS_PHONE, WEBSITE, ROLE_FK) VALUES " &
-             "(1, 'Ann', 'Lee', 'ann@mail.com', '555-0100', 'www.mail.com', 2), (2, '', 'Lee', 'ann.mail.com', 'x555', 'mail.com', 0)",
-             "INSERT INTO TRAN_COMPANY (TRAN_ID_FK, INVOICE_DATE, INVOICE_NO, SALES_PERSON) VALUES (1, '1/15/2020', 'INV-1', 9), (2, '13/01/2020', '', 8)",
+             "(1, 'Ann', 'Lee', 'ann@mail.com', '555-0100', 'www.mail.com', 2), (2, '', 'Lee', 'ann.mail.com', 'x555', 'mail.com', 0), (3, 'Ann', 'Lee', '', '', '', 2)",
+             "INSERT INTO TRAN_COMPANY (TRAN_ID_FK, INVOICE_DATE, INVOICE_NO, SALES_PERSON) VALUES (1, '1/15/2020', 'INV-1', 9), (2, '13/01/2020', '', 8), (3, '2020-01-15', 'INV-3', 8)",
              "INSERT INTO TRAN_ITEM VALUES (1, 'SN1', 'p1', 2), (2, '', 'P1', 0), (2, 'SN2', 'ZZ', 1)")
         Assert.Equal("", objValid.IsValidTransaction(1, True, "D21", "5"))
         Assert.Equal("", objValid.IsValidTransaction(1, False, "D21", "5"))
@@ -35,6 +36,8 @@ Public Class ValidTransactionTests
         Assert.Equal("sPerson,", objValid.IsValidTransaction(1, True, "D21", "3"))
         Assert.Equal("FName,bphone,email,website,role,date,sPerson,invoicenumber,qty,0,Serial,0,Item,1,", objValid.IsValidTransaction(2, True, "D21", "5"))
         Assert.Equal("FName,", objValid.IsValidTransaction(2, False, "D21", "5"))
+        ' a date without "/" is checked as a date, and the checks after it still run
+        Assert.Equal("sPerson,", objValid.IsValidTransaction(3, True, "D21", "5"))
     End Sub
 
     <Fact>
