@@ -16,7 +16,6 @@ Public Class Upload
         Try
 
             Dim img As String = ""
-            Dim strimg_path As String = ""
             Dim str_Img As String = ""
             Dim str As String = "select * from DEALER_LOGO where Dealer_Id_Fk =" & Val(UserId)
             Dim VirtualPath As String = AppDomain.CurrentDomain.BaseDirectory
